@@ -22,6 +22,7 @@ Public Class TcYunXian
         Diameter = 1000 * n
 
         If GetPoint(StartPt, "选择插入点: ") = False Then Exit Sub
+        EndPt = StartPt
 
         Dim DB As Database = HostApplicationServices.WorkingDatabase
         Dim Ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
