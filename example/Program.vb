@@ -6,11 +6,11 @@ Module Program
             ToDictionary(Function(M) M.GetCustomAttribute(Of CommandMethodAttribute)().GlobalName, StringComparer.OrdinalIgnoreCase)
         Do
             Console.Write("Command: ")
-            Dim Name As String = Console.ReadLine()
+            Dim Name As String = Console.ReadLine()?.Trim()
             If Name Is Nothing Then Exit Do
             Dim Method As MethodInfo = Nothing
-            If Not Commands.TryGetValue(Name.Trim(), Method) Then
-                Console.WriteLine("Unknown command """ & Name.Trim() & """.")
+            If Not Commands.TryGetValue(Name, Method) Then
+                Console.WriteLine("Unknown command """ & Name & """.")
                 Continue Do
             End If
             Method.Invoke(Activator.CreateInstance(Method.DeclaringType), Nothing)
