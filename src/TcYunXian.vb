@@ -74,9 +74,9 @@ Public Class TcYunXian
                     Count_Y = LenY \ Diameter
                     Pl = New Polyline()
                     Pl.SetDatabaseDefaults()
-                    ' Arcs are used once either side holds more than one Diameter; otherwise a
-                    ' plain rectangle of width H is drawn.
-                    If Count_X > 1 Or Count_Y > 1 Then
+                    ' Arcs are used once either side holds more than one Diameter and neither
+                    ' holds none; otherwise a plain rectangle of width H is drawn.
+                    If (Count_X > 1 Or Count_Y > 1) And Count_X > 0 And Count_Y > 0 Then
                         ' The cloud is anchored at the top-right corner and spans whole multiples
                         ' of Diameter, so a 3500 wide area gets arcs over only 3000 and the rest
                         ' on the left and bottom stays uncovered.

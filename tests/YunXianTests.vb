@@ -32,9 +32,14 @@ Public Class YunXianTests
         Assert.False(Pl.Closed)
     End Sub
 
-    <Fact> Public Sub SmallAreaDrawsClosedRectangle()
-        Dim Pl As Polyline = Assert.Single(Run("0,0" & vbLf & "800,600" & vbLf))
-        Assert.Equal({"800,600", "0,600", "0,0", "800,0"}, Vertices(Pl))
+    ' A side with no whole arc gets the rectangle too, however long the other side is.
+    <Theory>
+    <InlineData(800, 600)>
+    <InlineData(500, 3000)>
+    <InlineData(3500, 500)>
+    Public Sub SmallAreaDrawsClosedRectangle(ByVal X As Integer, ByVal Y As Integer)
+        Dim Pl As Polyline = Assert.Single(Run("0,0" & vbLf & $"{X},{Y}" & vbLf))
+        Assert.Equal({$"{X},{Y}", $"0,{Y}", "0,0", $"{X},0"}, Vertices(Pl))
         For i As Integer = 0 To 3
             Assert.Equal(0, Pl.GetBulgeAt(i))
             Assert.Equal(90, Pl.GetStartWidthAt(i))
