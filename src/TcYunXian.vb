@@ -55,7 +55,7 @@ Public Class TcYunXian
             If Pt = EndPt Then
                 Return SamplerStatus.NoChange
             Else
-                Dim ptLeftButtom As New Point3d(Min(StartPt.X, Pt.X), Min(StartPt.Y, Pt.Y), 0)
+                Dim ptLeftBottom As New Point3d(Min(StartPt.X, Pt.X), Min(StartPt.Y, Pt.Y), 0)
                 Dim ptRightTop As New Point3d(Max(StartPt.X, Pt.X), Max(StartPt.Y, Pt.Y), 0)
                 ' Tan(PI/4) is 1, so each segment is a semicircle; vertices 1000 apart give arcs
                 ' of radius 500.
@@ -66,11 +66,11 @@ Public Class TcYunXian
                 Dim LenY As Long
                 Dim Count_Y As Short
                 With ptRightTop
-                    Len = .X - ptLeftButtom.X
+                    Len = .X - ptLeftBottom.X
                     ' Integer division counts whole arcs only, so a width of 3500 with Diameter
                     ' 1000 gives 3.
                     Count_X = Len \ Diameter
-                    LenY = .Y - ptLeftButtom.Y
+                    LenY = .Y - ptLeftBottom.Y
                     Count_Y = LenY \ Diameter
                     Pl = New Polyline()
                     Pl.SetDatabaseDefaults()
@@ -80,7 +80,7 @@ Public Class TcYunXian
                         ' The cloud is anchored at the top-right corner and spans whole multiples
                         ' of Diameter, so a 3500 wide area gets arcs over only 3000 and the rest
                         ' on the left and bottom stays uncovered.
-                        Dim ptLeftButtonNew As New Point3d(.X - Diameter * Count_X, .Y - Diameter * Count_Y, 0)
+                        Dim ptLeftBottomNew As New Point3d(.X - Diameter * Count_X, .Y - Diameter * Count_Y, 0)
                         Dim ptRightCenter As New Point3d(.X - Diameter * Count_X, .Y, 0)
                         Dim ptTopCenter As New Point3d(.X, .Y - Diameter * Count_Y, 0)
                         ' Vertices run left along the top, down the left side, right along the
@@ -94,7 +94,7 @@ Public Class TcYunXian
                             Pl.AddVertexAt(Count_X + i, New Point2d(ptRightCenter.X, ptRightCenter.Y - i * Diameter), Bulge, 0, H)
                         Next
                         For i As Short = 1 To Count_X
-                            Pl.AddVertexAt(Count_X + Count_Y + i, New Point2d(ptLeftButtonNew.X + i * Diameter, ptLeftButtonNew.Y), Bulge, 0, H)
+                            Pl.AddVertexAt(Count_X + Count_Y + i, New Point2d(ptLeftBottomNew.X + i * Diameter, ptLeftBottomNew.Y), Bulge, 0, H)
                         Next
                         ' The last vertex lands on the first one, which closes the outline without
                         ' setting Closed.
@@ -103,9 +103,9 @@ Public Class TcYunXian
                         Next
                     Else
                         Pl.AddVertexAt(0, New Point2d(.X, .Y), 0, H, H)
-                        Pl.AddVertexAt(1, New Point2d(ptLeftButtom.X, .Y), 0, H, H)
-                        Pl.AddVertexAt(2, New Point2d(ptLeftButtom.X, ptLeftButtom.Y), 0, H, H)
-                        Pl.AddVertexAt(3, New Point2d(.X, ptLeftButtom.Y), 0, H, H)
+                        Pl.AddVertexAt(1, New Point2d(ptLeftBottom.X, .Y), 0, H, H)
+                        Pl.AddVertexAt(2, New Point2d(ptLeftBottom.X, ptLeftBottom.Y), 0, H, H)
+                        Pl.AddVertexAt(3, New Point2d(.X, ptLeftBottom.Y), 0, H, H)
                         Pl.Closed = True
                     End If
                 End With
