@@ -81,8 +81,8 @@ Public Class TcYunXian
                         ' of Diameter, so a 3500 wide area gets arcs over only 3000 and the rest
                         ' on the left and bottom stays uncovered.
                         Dim ptLeftBottomNew As New Point3d(.X - Diameter * Count_X, .Y - Diameter * Count_Y, 0)
-                        Dim ptRightCenter As New Point3d(.X - Diameter * Count_X, .Y, 0)
-                        Dim ptTopCenter As New Point3d(.X, .Y - Diameter * Count_Y, 0)
+                        Dim ptLeftTopNew As New Point3d(.X - Diameter * Count_X, .Y, 0)
+                        Dim ptRightBottomNew As New Point3d(.X, .Y - Diameter * Count_Y, 0)
                         ' Vertices run left along the top, down the left side, right along the
                         ' bottom, then up the right side; each loop continues at the index where
                         ' the last one stopped.
@@ -91,7 +91,7 @@ Public Class TcYunXian
                             Pl.AddVertexAt(i, New Point2d(.X - i * Diameter, .Y), Bulge, 0, H)
                         Next
                         For i As Short = 1 To Count_Y
-                            Pl.AddVertexAt(Count_X + i, New Point2d(ptRightCenter.X, ptRightCenter.Y - i * Diameter), Bulge, 0, H)
+                            Pl.AddVertexAt(Count_X + i, New Point2d(ptLeftTopNew.X, ptLeftTopNew.Y - i * Diameter), Bulge, 0, H)
                         Next
                         For i As Short = 1 To Count_X
                             Pl.AddVertexAt(Count_X + Count_Y + i, New Point2d(ptLeftBottomNew.X + i * Diameter, ptLeftBottomNew.Y), Bulge, 0, H)
@@ -99,7 +99,7 @@ Public Class TcYunXian
                         ' The last vertex lands on the first one, which closes the outline without
                         ' setting Closed.
                         For i As Short = 1 To Count_Y
-                            Pl.AddVertexAt(Count_X + Count_Y + Count_X + i, New Point2d(ptTopCenter.X, ptTopCenter.Y + i * Diameter), Bulge, 0, H)
+                            Pl.AddVertexAt(Count_X + Count_Y + Count_X + i, New Point2d(ptRightBottomNew.X, ptRightBottomNew.Y + i * Diameter), Bulge, 0, H)
                         Next
                     Else
                         Pl.AddVertexAt(0, New Point2d(.X, .Y), 0, H, H)
