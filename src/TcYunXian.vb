@@ -24,7 +24,6 @@ Public Class TcYunXian
         If GetPoint(StartPt, "选择插入点: ") = False Then Exit Sub
         EndPt = StartPt
 
-        Dim DB As Database = HostApplicationServices.WorkingDatabase
         Dim Ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
         Dim PR As PromptResult = Ed.Drag(Me)
 
